@@ -90,7 +90,6 @@ Namespace POS.Devices
                 Not Directory.Exists(Path.Combine(root, DeviceName)) Then Return Done(OPOS_E_NOEXIST)
             _folder = Path.GetFullPath(Path.Combine(root, DeviceName))
             _context = If(SynchronizationContext.Current, New SynchronizationContext())
-            _coverOpen = False
             Return Done(OPOS_SUCCESS)
         End Function
 

@@ -18,15 +18,15 @@ Public Class Form1
         btnPrintNVLogo.Enabled = False
     End Sub
 
-    Private Sub _IOPOSPOSPrinterEvents_OutputCompleteEventEventHandler(OutputID As Integer)
+    Private Sub _IOPOSPOSPrinterEvents_OutputCompleteEventEventHandler(OutputID As Integer) Handles _printer.OutputCompleteEvent
         MessageBox.Show("Complete printing " & OutputID, "OutputComplete")
     End Sub
 
     ''' <summary>
-    ''' Status 11 and 24 disable the print buttons. Any other status enables all six, Exit included,
-    ''' even while the device is still open.
+    ''' Status 11 and 24 disable the print buttons. Any other status enables them again; Exit is
+    ''' left as Open and Close Service set it.
     ''' </summary>
-    Private Sub _IOPOSPOSPrinterEvents_StatusUpdateEventEventHandler(Data As Integer)
+    Private Sub _IOPOSPOSPrinterEvents_StatusUpdateEventEventHandler(Data As Integer) Handles _printer.StatusUpdateEvent
         Dim _flag As Boolean = True
         Select Case Data
 
@@ -41,10 +41,9 @@ Public Class Form1
         btnAsynchronous.Enabled = _flag
         btnPrintBitmap.Enabled = _flag
         btnPrintNVLogo.Enabled = _flag
-        btnExit.Enabled = _flag
     End Sub
 
-    Private Sub _IOPOSPOSPrinterEvents_ErrorEventEventHandler(ResultCode As Integer, ResultCodeExtended As Integer, ErrorLocus As Integer, ByRef pErrorResponse As Integer)
+    Private Sub _IOPOSPOSPrinterEvents_ErrorEventEventHandler(ResultCode As Integer, ResultCodeExtended As Integer, ErrorLocus As Integer, ByRef pErrorResponse As Integer) Handles _printer.ErrorEvent
 
         MessageBox.Show("Printer Error." & vbCrLf & vbCrLf & "ResultCode = " & ResultCode & vbCrLf & "ResultCodeExtended = " & ResultCodeExtended, "ErrorEvent")
     End Sub
@@ -240,6 +239,7 @@ Public Class Form1
         strCenterAlign = escSeq & "|cA" & "Thank you for coming to our shop!" & vbLf
         strDateTime = escSeq & "|cA" & dateText & vbCrLf & vbCrLf
 
+        _printer.AsyncMode = True
         _printer.TransactionPrint(2, 11)
 
         _printer.PrintNormal(2, strAsynchronous)
@@ -265,6 +265,7 @@ Public Class Form1
         '     4. Print Transaction End
         '########################################
         _printer.TransactionPrint(2, 12)
+        _printer.AsyncMode = False
         If _printer.ResultCode <> 0 Then
             MessageBox.Show("POS Printer can't use", "Asynchronous Print", MessageBoxButtons.OK)
 
