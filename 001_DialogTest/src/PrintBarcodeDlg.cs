@@ -174,7 +174,7 @@ namespace DialogTest
 
 			//Code128C
 			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,"Code 128 C-Type \n");
-			opos.PrintBarCode(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,"{C12345",OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BCS_Code128,40,opos.RecLineWidth,OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BC_CENTER,OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BC_TEXT_BELOW);			
+			opos.PrintBarCode(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,"{C123456",OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BCS_Code128,40,opos.RecLineWidth,OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BC_CENTER,OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BC_TEXT_BELOW);			
 
 			//Codabar
 			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,"Codabar \n");

@@ -296,13 +296,12 @@ namespace DialogTest
 			//PrintMemoryBitmap method
 			try
 			{
-				ImageConverter converter	=	new	ImageConverter();
-				// The Image from the file is never disposed, so the file may stay locked while the
-				// dialog is open.
+				System.IO.MemoryStream bmpStream	=	new	System.IO.MemoryStream();
 				Image image					=	Image.FromFile(imageFilePath);
-				// ImageConverter serializes the image to bytes, using the image's own stored
-				// format.
-				byte[]	newData				=	(byte[])converter.ConvertTo(image,typeof(byte[]));
+				// Whatever the file's own format, the bytes are a BMP, as PTR_BMT_BMP below declares.
+				image.Save(bmpStream,ImageFormat.Bmp);
+				image.Dispose();
+				byte[]	newData				=	bmpStream.ToArray();
 	
 				// Change to the streamData
 				StringBuilder newStringBuffer	=	new	StringBuilder();

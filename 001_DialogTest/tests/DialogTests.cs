@@ -51,13 +51,15 @@ namespace DialogTest.Tests
 			}
 		}
 
-		[Fact]
-		public void EachBitmapButtonPrintsTheChosenBitmap()
+		[Theory]
+		[InlineData("logo.bmp")]
+		[InlineData("logo.png")]
+		public void EachBitmapButtonPrintsTheChosenBitmap(string name)
 		{
 			using(Bench bench = new Bench())
 			using(Form dialog = Bench.Start("bitmap"))
 			{
-				bench.FileToChoose = bench.Image("logo.bmp", 120, ImageFormat.Bmp);
+				bench.FileToChoose = bench.Image(name, 120, name.EndsWith(".png") ? ImageFormat.Png : ImageFormat.Bmp);
 				Bench.Click(dialog, "button1");
 				Bench.Click(dialog, "button2");
 				Bench.Click(dialog, "button3");
@@ -82,20 +84,6 @@ namespace DialogTest.Tests
 				Bench.Click(dialog, "button3");
 
 				Assert.Equal("", bench.Receipt);
-			}
-		}
-
-		[Fact]
-		public void PrintMemoryBitmapSaysSoWhenTheImageIsNoBmp()
-		{
-			using(Bench bench = new Bench())
-			using(Form dialog = Bench.Start("bitmap"))
-			{
-				bench.FileToChoose = bench.Image("logo.png", 120, ImageFormat.Png);
-				Bench.Click(dialog, "button3");
-
-				Assert.Equal(new[]{"Failed to use PrintMemoryBitmap method"}, bench.Messages);
-				Assert.Equal("PrintMemoryBitmap Method\n\n" + new string('-', 38) + " cut\n", bench.Receipt);
 			}
 		}
 

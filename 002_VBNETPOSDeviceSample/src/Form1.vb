@@ -70,8 +70,8 @@ Public Class Form1
             _printer.DeviceEnabled = True
         Catch ex As Exception
             MessageBox.Show("Start OPOS ERROR : " & ex.ToString(), "START", MessageBoxButtons.OK)
+            Return
         End Try
-        ' Both early Returns skip this, but an exception in the Try still reaches it.
         btnOpenService.Enabled = False
         btnCloseService.Enabled = True
         btnTransaction.Enabled = True
@@ -88,15 +88,12 @@ Public Class Form1
             ' Teardown goes in reverse order of setup: disable, release, then close.
             _printer.DeviceEnabled = False
 
-            ' If release fails, the device is still closed, and the buttons stay as they were.
+            ' If release fails, the device is still closed, and the buttons are set as after a close.
             If (_printer.ReleaseDevice() <> 0) Then
                 _printer.Close()
 
                 MessageBox.Show("ReleaseDevice failed", "STOP", MessageBoxButtons.OK)
-                Return
-            End If
-
-            If (_printer.Close() <> 0) Then
+            ElseIf (_printer.Close() <> 0) Then
                 MessageBox.Show("Close failed", "STOP", MessageBoxButtons.OK)
                 Return
             End If
@@ -199,7 +196,7 @@ Public Class Form1
         _printer.PrintBarCode(2, "{BCode 128", 110, 40, _printer.RecLineWidth, -2, -13)
 
         _printer.PrintNormal(2, "Code 128 C-Type " & vbLf)
-        _printer.PrintBarCode(2, "{C12345", 110, 40, _printer.RecLineWidth, -2, -13)
+        _printer.PrintBarCode(2, "{C123456", 110, 40, _printer.RecLineWidth, -2, -13)
 
         _printer.PrintNormal(2, "Codabar " & vbLf)
         _printer.PrintBarCode(2, "A102456A", 107, 40, _printer.RecLineWidth, -2, -13)
@@ -335,10 +332,12 @@ Public Class Form1
             '#################################################
             '          Print bitmap
             '#################################################
-            Dim converter As System.Drawing.ImageConverter = New System.Drawing.ImageConverter()
-            ' ImageConverter gives the encoded bytes of the image, not raw pixels.
+            Dim bmpStream As MemoryStream = New MemoryStream()
+            ' Whatever the file's own format, the bytes are a BMP, as type 1 below declares.
             Dim logoImage As Drawing.Image = Drawing.Image.FromFile(filename)
-            Dim imageBytes As Byte() = DirectCast(converter.ConvertTo(logoImage, GetType(Byte())), Byte())
+            logoImage.Save(bmpStream, Drawing.Imaging.ImageFormat.Bmp)
+            logoImage.Dispose()
+            Dim imageBytes As Byte() = bmpStream.ToArray()
             Dim sb As StringBuilder = New StringBuilder()
 
             ' With BinaryConversion 2, each byte travels as three decimal digits. For example,

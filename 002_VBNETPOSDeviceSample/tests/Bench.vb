@@ -62,10 +62,10 @@ Friend NotInheritable Class Bench
         Next
     End Sub
 
-    Public Function Bitmap(width As Integer) As String
-        Dim file As String = Path.Combine(_root, "logo.bmp")
+    Public Function Bitmap(width As Integer, name As String) As String
+        Dim file As String = Path.Combine(_root, name)
         Using image As New Bitmap(width, 40)
-            image.Save(file, ImageFormat.Bmp)
+            image.Save(file, If(name.EndsWith(".png"), ImageFormat.Png, ImageFormat.Bmp))
         End Using
         Return file
     End Function

@@ -94,10 +94,12 @@ Public Class Form1Tests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub PrintBitmapPrintsTheChosenBitmapThreeWays()
+    <Theory>
+    <InlineData("logo.bmp")>
+    <InlineData("logo.png")>
+    Public Sub PrintBitmapPrintsTheChosenBitmapThreeWays(name As String)
         Using bench As New Bench()
-            bench.FileToChoose = bench.Bitmap(120)
+            bench.FileToChoose = bench.Bitmap(120, name)
             bench.Click("btnOpenService", "btnPrintBitmap")
 
             Dim receipt As String = bench.Receipt
