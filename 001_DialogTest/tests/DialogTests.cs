@@ -44,7 +44,7 @@ namespace DialogTest.Tests
 
 				string receipt = bench.Receipt;
 				foreach(string barcode in new[]{"Code 39 barcode 012378901", "Code 93 barcode 0128765", "Interleaved 2 of 5 barcode 098321",
-					"Code 128 barcode {ACODE 128", "Code 128 barcode {BCode 128", "Code 128 barcode {C12345"})
+					"Code 128 barcode {ACODE 128", "Code 128 barcode {BCode 128", "Code 128 barcode {C123456"})
 					Assert.Equal(1, Count(receipt, barcode));
 				Assert.Equal(2, Count(receipt, "Codabar barcode A102456A"));
 				Assert.EndsWith(" cut\n", receipt);
