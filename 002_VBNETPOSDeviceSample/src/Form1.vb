@@ -18,7 +18,7 @@ Public Class Form1
         btnPrintNVLogo.Enabled = False
     End Sub
 
-    Private Sub _IOPOSPOSPrinterEvents_OutputCompleteEventEventHandler(OutputID As Integer) Handles _printer.OutputCompleteEvent
+    Private Sub _printer_OutputCompleteEvent(OutputID As Integer) Handles _printer.OutputCompleteEvent
         MessageBox.Show("Complete printing " & OutputID, "OutputComplete")
     End Sub
 
@@ -26,7 +26,7 @@ Public Class Form1
     ''' Status 11 and 24 disable the print buttons. Any other status enables them again; Exit is
     ''' left as Open and Close Service set it.
     ''' </summary>
-    Private Sub _IOPOSPOSPrinterEvents_StatusUpdateEventEventHandler(Data As Integer) Handles _printer.StatusUpdateEvent
+    Private Sub _printer_StatusUpdateEvent(Data As Integer) Handles _printer.StatusUpdateEvent
         Dim _flag As Boolean = True
         Select Case Data
 
@@ -43,7 +43,7 @@ Public Class Form1
         btnPrintNVLogo.Enabled = _flag
     End Sub
 
-    Private Sub _IOPOSPOSPrinterEvents_ErrorEventEventHandler(ResultCode As Integer, ResultCodeExtended As Integer, ErrorLocus As Integer, ByRef pErrorResponse As Integer) Handles _printer.ErrorEvent
+    Private Sub _printer_ErrorEvent(ResultCode As Integer, ResultCodeExtended As Integer, ErrorLocus As Integer, ByRef pErrorResponse As Integer) Handles _printer.ErrorEvent
 
         MessageBox.Show("Printer Error." & vbCrLf & vbCrLf & "ResultCode = " & ResultCode & vbCrLf & "ResultCodeExtended = " & ResultCodeExtended, "ErrorEvent")
     End Sub
