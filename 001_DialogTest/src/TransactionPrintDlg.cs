@@ -135,25 +135,25 @@ namespace DialogTest
 		/// </summary>
 		private void button1_Click(object sender, System.EventArgs e)
 		{
-			string	optionString11;
-			string	optionString1C;
-			string	tmpLine;
+			string	rightAlignString;
+			string	centerAlignString;
+			string	dateTimeString;
 			DateTime now	= DateTime.Now;
 
 			// "ESC|rA" right-aligns the line and "ESC|cA" centres it.
-			optionString11	=	"\x001B|rA"+"TEL (123)-456-7890\n\n\n";
-			optionString1C	=	"\x001B|cA"+"Thank you for coming to our shop!\n";
+			rightAlignString	=	"\x001B|rA"+"TEL (123)-456-7890\n\n\n";
+			centerAlignString	=	"\x001B|cA"+"Thank you for coming to our shop!\n";
 			// The {0:u} format gives a sortable universal-style date and time, such as 2000-01-02
 			// 03:04:05Z. It applies no time zone conversion to the local time.
-			tmpLine			= string.Format("\x001B|cA{0:u}",now)+"\n\n";
+			dateTimeString	=	string.Format("\x001B|cA{0:u}",now)+"\n\n";
 
 
 			opos.TransactionPrint(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_TP_TRANSACTION);
 		
 			// Start printing
-			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,optionString11);
-			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,optionString1C);
-			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,tmpLine);
+			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,rightAlignString);
+			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,centerAlignString);
+			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,dateTimeString);
 
 			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,  "Chicken                             $10.00\n");
 			opos.PrintNormal(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,  "Hamburger                           $20.00\n");

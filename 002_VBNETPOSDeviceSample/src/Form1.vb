@@ -115,7 +115,7 @@ Public Class Form1
     Private Sub btnTransaction_Click(sender As Object, e As EventArgs) Handles btnTransaction.Click
         Dim dateText As String
         Dim escSeq As String
-        Dim strLeftAlign As String
+        Dim strRightAlign As String
         Dim strCenterAlign As String
         Dim strDateTime As String
         ' ESC followed by "|" starts an OPOS escape sequence. Here rA right-aligns, cA centres, uC
@@ -124,7 +124,7 @@ Public Class Form1
         ' The Date is turned into text in the current culture's format.
         dateText = System.DateTime.Now
 
-        strLeftAlign = escSeq & "|rA" & "TEL (123)-456-7890" & vbLf & vbLf & vbLf
+        strRightAlign = escSeq & "|rA" & "TEL (123)-456-7890" & vbLf & vbLf & vbLf
         strCenterAlign = escSeq & "|cA" & "Thank you for coming to our shop!" & vbLf
         strDateTime = escSeq & "|cA" & dateText & vbCrLf & vbCrLf
 
@@ -132,7 +132,7 @@ Public Class Form1
         ' output together.
         _printer.TransactionPrint(2, 11)
 
-        _printer.PrintNormal(2, strLeftAlign)
+        _printer.PrintNormal(2, strRightAlign)
         _printer.PrintNormal(2, strCenterAlign)
         _printer.PrintNormal(2, strDateTime)
 
@@ -222,8 +222,8 @@ Public Class Form1
     Private Sub btnAsynchronous_Click(sender As Object, e As EventArgs) Handles btnAsynchronous.Click
         Dim dateText As String
         Dim escSeq As String
-        Dim strAsynchronous As String
-        Dim strLeftAlign As String
+        Dim strBitmap As String
+        Dim strRightAlign As String
         Dim strCenterAlign As String
         Dim strDateTime As String
         escSeq = Chr(&H1B)
@@ -231,16 +231,16 @@ Public Class Form1
 
         ' "|1B" prints the bitmap stored as number 1 by SetBitmap, whatever file was last
         ' registered there.
-        strAsynchronous = escSeq & "|1B" & vbLf & vbLf
-        strLeftAlign = escSeq & "|rA" & "TEL (123)-456-7890" & vbLf & vbLf & vbLf
+        strBitmap = escSeq & "|1B" & vbLf & vbLf
+        strRightAlign = escSeq & "|rA" & "TEL (123)-456-7890" & vbLf & vbLf & vbLf
         strCenterAlign = escSeq & "|cA" & "Thank you for coming to our shop!" & vbLf
         strDateTime = escSeq & "|cA" & dateText & vbCrLf & vbCrLf
 
         _printer.AsyncMode = True
         _printer.TransactionPrint(2, 11)
 
-        _printer.PrintNormal(2, strAsynchronous)
-        _printer.PrintNormal(2, strLeftAlign)
+        _printer.PrintNormal(2, strBitmap)
+        _printer.PrintNormal(2, strRightAlign)
         _printer.PrintNormal(2, strCenterAlign)
         _printer.PrintNormal(2, strDateTime)
 
@@ -301,10 +301,10 @@ Public Class Form1
         
         Dim filename As String = String.Empty
         Dim escSeq As String
-        Dim strAsynchronous As String = String.Empty
+        Dim strBitmap As String = String.Empty
 
             escSeq = Chr(&H1B)
-            strAsynchronous = escSeq & "|1B" & vbCrLf
+            strBitmap = escSeq & "|1B" & vbCrLf
             filename = ShowFileOpenDialog()
             If filename.Length = 0 Then
                 Return
@@ -322,7 +322,7 @@ Public Class Form1
                 _printer.SetBitmap(1, 2, filename, -11, -2)
                 _printer.TransactionPrint(2, 11)
                 _printer.PrintNormal(2, "SetBitmap Method" & vbCrLf)
-                _printer.PrintNormal(2, strAsynchronous)
+                _printer.PrintNormal(2, strBitmap)
                 _printer.PrintNormal(2, escSeq & "|fP")
 
                 _printer.PrintNormal(2, "PrintBitmap Method" & vbCrLf)
@@ -374,7 +374,7 @@ Public Class Form1
         Dim dateText As String
         Dim fs As String
         Dim printNVLogo As String
-        Dim nDotLine As String
+        Dim nLogoNumber As String
         Dim nMode As String
 
         escSeq = Chr(&H1B)
@@ -383,13 +383,13 @@ Public Class Form1
         printNVLogo = "p"
         ' FS p n m is the ESC/POS command to print stored NV logo n. Here n is byte 1, and m is
         ' the character "0" rather than byte 0.
-        nDotLine = Chr(1)
+        nLogoNumber = Chr(1)
         nMode = CStr(0)
 
         Try
             _printer.TransactionPrint(2, 11)
 
-            _printer.PrintNormal(2, fs & printNVLogo & nDotLine & nMode & vbCrLf)
+            _printer.PrintNormal(2, fs & printNVLogo & nLogoNumber & nMode & vbCrLf)
 
             _printer.PrintNormal(2, escSeq & "|rA" & "TEL (123)-456-7890" & vbLf & vbLf & vbLf)
 
