@@ -187,14 +187,8 @@ namespace DialogTest
 			// Evaluate the file name
 			if(dlgResult == DialogResult.OK)
 			{
-				string	localFileString	=	openDlg.SafeFileName;
-				string	localPathString	=	openDlg.FileName;
-				// The result of Replace is discarded, so the full path with the file name is
-				// returned unchanged.
-				localPathString.Replace(localFileString,"");
-				
 				// Return the file path
-				return	localPathString;
+				return	openDlg.FileName;
 			}
 			else
 			{

@@ -285,12 +285,7 @@ Public Class Form1
 
             Dim dlgResult As DialogResult = dlg.ShowDialog()
             If dlgResult = System.Windows.Forms.DialogResult.OK Then
-                Dim strFileName As String
-                strFileName = dlg.SafeFileName
-                Dim strFilePath As String
-                strFilePath = dlg.FileName
-                strFilePath.Replace(strFileName, "")
-                Return strFilePath
+                Return dlg.FileName
             End If
 
             Return ""
@@ -371,20 +366,18 @@ Public Class Form1
     ''' </summary>
     Private Sub btnPrintNVLogo_Click(sender As Object, e As EventArgs) Handles btnPrintNVLogo.Click
         Dim escSeq As String
-        Dim dateText As String
         Dim fs As String
         Dim printNVLogo As String
         Dim nLogoNumber As String
         Dim nMode As String
 
         escSeq = Chr(&H1B)
-        dateText = System.DateTime.Now
         fs = Chr(&H1C)
         printNVLogo = "p"
         ' FS p n m is the ESC/POS command to print stored NV logo n. Here n is byte 1, and m is
         ' the character "0" rather than byte 0.
         nLogoNumber = Chr(1)
-        nMode = CStr(0)
+        nMode = "0"
 
         Try
             _printer.TransactionPrint(2, 11)
