@@ -314,7 +314,7 @@ namespace DialogTest
 				opos.BinaryConversion	=	OposPOSPrinter_CCO.OPOSPOSPrinterConst.OPOS_BC_DECIMAL;
 				// A nonzero return is a failure; the message is shown and the cut is still
 				// printed.
-				if(opos.PrintMemoryBitmap(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,newStringBuffer.ToString(),OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BMT_BMP,OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BM_ASIS,-2)!=0)
+				if(opos.PrintMemoryBitmap(OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_S_RECEIPT,newStringBuffer.ToString(),OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BMT_BMP,OposPOSPrinter_CCO.OPOSPOSPrinterConst.PTR_BM_ASIS,-2)!=OposPOSPrinter_CCO.OPOSPOSPrinterConst.OPOS_SUCCESS)
 				{
 					MessageBox.Show("Failed to use PrintMemoryBitmap method","PrintMemoryBitmap",MessageBoxButtons.OK);
 				}
