@@ -52,16 +52,17 @@ namespace DialogTest.Tests
 			return form;
 		}
 
-		public static void Click(Form form, string button)
+		public static void Click(Form form, params string[] buttons)
 		{
-			((Button)form.Controls[button]).PerformClick();
+			foreach(string button in buttons)
+				((Button)form.Controls[button]).PerformClick();
 		}
 
-		public string Image(string name, int width, ImageFormat format)
+		public string Image(string name, int width)
 		{
 			string file = Path.Combine(root, name);
 			using(Bitmap image = new Bitmap(width, 40))
-				image.Save(file, format);
+				image.Save(file, name.EndsWith(".png") ? ImageFormat.Png : ImageFormat.Bmp);
 			return file;
 		}
 

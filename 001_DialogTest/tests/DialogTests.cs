@@ -1,4 +1,3 @@
-using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -59,10 +58,8 @@ namespace DialogTest.Tests
 			using(Bench bench = new Bench())
 			using(Form dialog = Bench.Start("bitmap"))
 			{
-				bench.FileToChoose = bench.Image(name, 120, name.EndsWith(".png") ? ImageFormat.Png : ImageFormat.Bmp);
-				Bench.Click(dialog, "button1");
-				Bench.Click(dialog, "button2");
-				Bench.Click(dialog, "button3");
+				bench.FileToChoose = bench.Image(name, 120);
+				Bench.Click(dialog, "button1", "button2", "button3");
 
 				string receipt = bench.Receipt;
 				Assert.Equal(new[]{"SetBitmap Method", "PrintBitmap Method", "PrintMemoryBitmap Method"},
@@ -79,9 +76,7 @@ namespace DialogTest.Tests
 			using(Bench bench = new Bench())
 			using(Form dialog = Bench.Start("bitmap"))
 			{
-				Bench.Click(dialog, "button1");
-				Bench.Click(dialog, "button2");
-				Bench.Click(dialog, "button3");
+				Bench.Click(dialog, "button1", "button2", "button3");
 
 				Assert.Equal("", bench.Receipt);
 			}
