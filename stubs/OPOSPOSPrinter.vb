@@ -167,13 +167,15 @@ Namespace POS.Devices
 
         ''' <summary>With BinaryConversion OPOS_BC_DECIMAL, Data holds each byte as three decimal digits.</summary>
         Public Function PrintMemoryBitmap(Station As Integer, Data As String, Type As Integer, Width As Integer, Alignment As Integer) As Integer Implements OPOSPOSPrinter.PrintMemoryBitmap
-            Dim bytes As Byte() = Encoding.GetEncoding(28591).GetBytes(Data)
+            Dim bytes As Byte()
             If BinaryConversion = OPOS_BC_DECIMAL Then
                 If Data.Length Mod 3 <> 0 Then Return Done(OPOS_E_ILLEGAL)
                 bytes = New Byte(Data.Length \ 3 - 1) {}
                 For i As Integer = 0 To bytes.Length - 1
                     If Not Byte.TryParse(Data.Substring(i * 3, 3), bytes(i)) Then Return Done(OPOS_E_ILLEGAL)
                 Next
+            Else
+                bytes = Encoding.GetEncoding(28591).GetBytes(Data)
             End If
             If Type <> PTR_BMT_BMP OrElse bytes.Length < 2 OrElse bytes(0) <> AscW("B"c) OrElse bytes(1) <> AscW("M"c) Then
                 Return Done(OPOS_E_EXTENDED, OPOS_EPTR_BADFORMAT)
